@@ -11,6 +11,8 @@ Public Class AsynchronousSocketClient
     Inherits Socket
 
     Private _sourceClient As DriverClient = Nothing
+    ' The Common whose listener accepted this client, set by AcceptCallback.
+    Friend CommonFunctions As Common
 
     Public Sub New(ByVal SourceClient As DriverClient)
         MyBase.New(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)

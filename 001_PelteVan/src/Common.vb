@@ -163,6 +163,7 @@ Public Class Common
         Dim sourceClient As New DriverClient(state)
 
         Dim Client As New AsynchronousSocketClient(sourceClient)
+        Client.CommonFunctions = Me
 
         ' Add the client to the list of connected clients
         ConnectedClients.Add(sourceClient)
