@@ -32,7 +32,6 @@ Public Class MultiStyleLine
     ' Common's text helpers use none of its lists, so this instance serves only them.
     Private Shared _textHelpers As New Common
 
-    Private _sourceStyle As String = String.Empty
     Private _regions As New List(Of StyleRegion)
     ''' <summary>
     ''' Starts False, so the flashing regions show their text until the first SetFlash.
@@ -46,12 +45,8 @@ Public Class MultiStyleLine
     ''' <summary>
     ''' Setting the style replaces all regions with those it names, each holding the style's text.
     ''' </summary>
-    Public Property SourceStyle() As String
-        Get
-            Return _sourceStyle
-        End Get
+    Public WriteOnly Property SourceStyle() As String
         Set(ByVal value As String)
-            _sourceStyle = value
             _regions.Clear()
             For Each RegionMatch As Match In Regex.Matches(value, "\[(\d+)(?:\*(\d+))?\]([^\[]*)")
                 Dim NewRegion As New StyleRegion
