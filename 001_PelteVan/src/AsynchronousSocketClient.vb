@@ -37,20 +37,26 @@ Public Class AsynchronousSocketClient
                 ' Read data from the client socket.   
                 Dim bytesRead As Integer = handler.EndReceive(ar)
 
-                ' Data was read from the client socket.
-                If bytesRead > 0 Then
-                    ' There  might be more data, so store the data received so far.
-                    state.sb.Append(Encoding.ASCII.GetString(state.buffer, 0, bytesRead))
+                ' The next receive's callback waits here until this one has parsed its commands.
+                SyncLock state
+                    ' Data was read from the client socket.
+                    If bytesRead > 0 Then
+                        ' There  might be more data, so store the data received so far.
+                        state.sb.Append(Encoding.ASCII.GetString(state.buffer, 0, bytesRead))
 
-                    'Read more data.
-                    handler.BeginReceive(state.buffer, 0, 1024, SocketFlags.None, New AsyncCallback(AddressOf ReadCallback), state)
-                End If
+                        'Read more data.
+                        handler.BeginReceive(state.buffer, 0, 1024, SocketFlags.None, New AsyncCallback(AddressOf ReadCallback), state)
+                    Else
+                        ' The client has closed the connection.
+                        CommonFunctions.ShutDownClient(_sourceClient)
+                    End If
 
-                'Check for End-of-Command flag (CrLf or \r\n)
-                If state.sb.Length > 0 Then
-                    'We have a new commmand from the client
-                    ParseCommands(state)
-                End If
+                    'Check for End-of-Command flag (CrLf or \r\n)
+                    If state.sb.Length > 0 Then
+                        'We have a new commmand from the client
+                        ParseCommands(state)
+                    End If
+                End SyncLock
 
             Catch ex As Exception
             End Try

@@ -19,7 +19,12 @@ Public Class DriverTests
     <Fact>
     Public Sub StartNewRunningAndMissingDisplay()
         Using Display As New StandIn(20), First As New DriverConnection, Second As New DriverConnection
-            First.Start(20)
+            ' A command in its own packet waits until START has given the client its display.
+            First.Send("START /port 20 /baud 19200 /parity 0 /databits 8 /stopbits 1")
+            Thread.Sleep(200)
+            First.Send("CLEARLINE /line 1")
+            First.Expect("OK: Successfully connected to display on COM20:")
+            First.Expect("OK: Cleared line 1.")
             Assert.True(Display.Got(4, 1, 17, 0, 0))
             Second.Start(20, "OK: Successfully connected to display already running on COM")
             Second.Send("START /port 29 /baud 19200 /parity 0 /databits 8 /stopbits 1")
@@ -117,6 +122,9 @@ Public Class DriverTests
         Using Display As New StandIn(28), First As New DriverConnection, Second As New DriverConnection
             First.Start(28)
             Second.Start(28, "already running on COM")
+            Using Leaver As New DriverConnection
+                Leaver.Start(28, "already running on COM")
+            End Using
             First.Send("DISCONNECT")
             Assert.True(First.Closed)
             ' The driver drops a client from its list only after closing its socket.

@@ -9,8 +9,7 @@ Public Class WindowTests
 
     ''' <summary>
     ''' Puts COM&lt;Port&gt; in the port list, as Windows would list it, and clicks CONNECT; then
-    ''' waits out the second after START's OK in which the driver does not yet take the client's
-    ''' commands for the display, as a user would.
+    ''' gives the driver a second to carry out the window's START and CLEAR, as a user would wait.
     ''' </summary>
     Private Sub Connect(ByVal Port As Integer)
         ElriVioWindow.Start()
