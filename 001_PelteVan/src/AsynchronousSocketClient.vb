@@ -77,7 +77,10 @@ Public Class AsynchronousSocketClient
     Private Sub SendCallback(ByVal ar As IAsyncResult)
         Dim handler As Socket = DirectCast(ar.AsyncState, Socket)
 
-        Dim bytesSent As Integer = handler.EndSend(ar)
+        Try
+            Dim bytesSent As Integer = handler.EndSend(ar)
+        Catch ex As Exception
+        End Try
     End Sub
     ' End of Send Callback
 

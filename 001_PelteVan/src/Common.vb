@@ -57,8 +57,11 @@ Public Class Common
             Return
         End If
         ' to the remote device.
-        Dim bytesSent As Integer = handler.EndSend(ar)
-        Console.WriteLine("Sent {0} bytes to client.", bytesSent)
+        Try
+            Dim bytesSent As Integer = handler.EndSend(ar)
+            Console.WriteLine("Sent {0} bytes to client.", bytesSent)
+        Catch ex As Exception
+        End Try
     End Sub 'SendCallback
 
 #End Region
