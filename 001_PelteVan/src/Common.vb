@@ -123,9 +123,9 @@ Public Class Common
         'Use the servers name and address
 
         Dim ipHostInfo As IPHostEntry = Dns.GetHostEntry("localhost")
-        ' The listener is an InterNetwork socket, so the first address resolved for localhost must
-        ' be IPv4 or Bind fails.
-        ipAddress = ipHostInfo.AddressList(0)
+        ' The listener is an InterNetwork socket, so it takes the first IPv4 address resolved for
+        ' localhost.
+        ipAddress = Array.Find(ipHostInfo.AddressList, Function(Address) Address.AddressFamily = AddressFamily.InterNetwork)
         ' The port is fixed and only a loopback address is bound, so only local programs can
         ' connect.
         Dim localEndPoint As New IPEndPoint(ipAddress, 6456)
