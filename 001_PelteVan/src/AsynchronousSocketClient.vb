@@ -212,7 +212,9 @@ Public Class AsynchronousSocketClient
                     NextStyle.DisplayStyle()
                     Dim CurrentBuffer() As Byte = NextStyle.GetBytes
                     If CurrentBuffer IsNot Nothing Then
-                        sourceDisplay.DirectWrite(CurrentBuffer)
+                        If Not sourceDisplay.DirectWrite(CurrentBuffer) Then
+                            CommonFunctions.SendClientText(SourceClient, "FAILED: Line " & NextStyle.DisplayLine & " could not be written to the display.")
+                        End If
                     End If
                     NextStyle.SetBytes(Nothing)
                 Next
@@ -241,7 +243,7 @@ Public Class AsynchronousSocketClient
         For Each Param As String In DisplayParams
             Dim ParamSplit() As String = Param.Split(" ")
             Dim Cmd As String = ParamSplit(0)
-            Dim Value As String = ParamSplit(1)
+            Dim Value As String = String.Join(" ", ParamSplit, 1, ParamSplit.Length - 1)
 
             Select Case Cmd.ToUpper
                 Case "PORT"
@@ -294,6 +296,8 @@ Public Class AsynchronousSocketClient
 
             'Assign the display port to the current client at this point
             sourceClient.DisplayPort = DisplayPort
+        Else
+            CommonFunctions.SendClientText(sourceClient, "FAILED: Insufficient parameters sent to START command.")
         End If
     End Sub
 
@@ -425,15 +429,17 @@ Public Class AsynchronousSocketClient
                 Next
 
                 'we have found a valid parameter, so let's continue
-                If StyleName > "" And DestinationLine > -1 Then
+                If StyleName > "" And DestinationLine > -1 And DestinationLine < sourceDisplay.MultiStyles.Count Then
                     Dim TempStyle As MultiStyleLine = sourceDisplay.MultiStyles(DestinationLine)
                     TempStyle.DisplayLine = DestinationLine
                     TempStyle.SourceDisplay = sourceDisplay
                     TempStyle.SourceStyle = StyleName
-                ElseIf StyleName = "" And DestinationLine > -1 Then
+                ElseIf StyleName = "" And DestinationLine > -1 And DestinationLine < sourceDisplay.MultiStyles.Count Then
                     'We only want to update the value property for the display.
                     Dim TempStyle As MultiStyleLine = sourceDisplay.MultiStyles(DestinationLine)
                     TempStyle.UpdateLineValue(DisplayType, StyleValue, DisplayValue)
+                Else
+                    CommonFunctions.SendClientText(SourceClient, "FAILED: Insufficient parameters sent to MULTISTYLE command.")
                 End If
             Else
                 CommonFunctions.SendClientText(SourceClient, "FAILED: Insufficient parameters sent to MULTISTYLE command.")
@@ -478,7 +484,7 @@ Public Class AsynchronousSocketClient
                 Next
 
                 'we have found a valid parameter, so let's continue
-                If DestinationLine <> -1 Then
+                If DestinationLine > -1 And DestinationLine < sourceDisplay.MultiStyles.Count Then
                     Dim CurrentStyle As MultiStyleLine = sourceDisplay.MultiStyles(DestinationLine)
                     CurrentStyle.UpdateScrollIndex()
                 End If
@@ -521,7 +527,7 @@ Public Class AsynchronousSocketClient
                 Next
 
                 'we have found a valid parameter, so let's continue
-                If DestinationLine <> -1 Then
+                If DestinationLine > -1 And DestinationLine < sourceDisplay.MultiStyles.Count Then
                     Dim CurrentStyle As MultiStyleLine = sourceDisplay.MultiStyles(DestinationLine)
                     CurrentStyle.SetFlash()
                 End If

@@ -86,11 +86,13 @@ Public Class CrystalFontz634
 
     ''' <summary>
     ''' Returns False if opening the port or any of the setup writes throws; the exception itself is
-    ''' discarded. The cursor is hidden and the screen cleared before wrap is turned off.
+    ''' discarded and the port closed again. The cursor is hidden and the screen cleared before wrap
+    ''' is turned off.
     ''' </summary>
     Public Function Connect() As Boolean
         Dim ReturnedResult As Boolean = False
 
+        _comPort.Close()
         _comPort = New SerialPort("COM" & _Port, _BaudRate, _Parity, _DataBits, _stopBits)
 
         _comPort.DtrEnable = _DTREnabled
@@ -108,6 +110,7 @@ Public Class CrystalFontz634
             SetWrapEnabled(False)
             ReturnedResult = True
         Catch ex As Exception
+            _comPort.Close()
         End Try
         Return ReturnedResult
     End Function 'Connect
@@ -332,13 +335,16 @@ Public Class CrystalFontz634
     End Sub
 
     ''' <summary>
-    ''' Writes raw byte sequences in one call; write errors are ignored.
+    ''' Writes raw byte sequences in one call; returns False when the write fails.
     ''' </summary>
     Public Function DirectWrite(ByVal Bytes() As Byte) As Boolean
+        Dim ReturnValue As Boolean = True
         Try
             _comPort.Write(Bytes, 0, Bytes.Length)
         Catch ex As Exception
+            ReturnValue = False
         End Try
+        Return ReturnValue
     End Function 'DirectWrite
 
     Public Sub Close()

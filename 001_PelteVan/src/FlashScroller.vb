@@ -37,7 +37,7 @@ Public Class FlashScroller
     End Sub
 
     Private Sub _flashTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles _flashTimer.Elapsed
-        _flashTimer.Stop()
+        sender.Stop()
         _FlashOn = Not _FlashOn
 
         ' The off phase blanks only the flashing text, so the scrolling part stays in view.
@@ -45,7 +45,7 @@ Public Class FlashScroller
         Dim ScrollWidth As Integer = Math.Max(0, 20 - DestinationColumn - FlashingText.Length)
         SourceDisplay.SendText(DestinationLine, DestinationColumn, ShownText & _scroller.NextScrollWindow(ScrollWidth))
 
-        _flashTimer.Start()
+        If sender Is _flashTimer Then sender.Start()
     End Sub
 
     Public Shadows Sub StopFlashing()

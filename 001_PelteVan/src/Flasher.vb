@@ -95,8 +95,9 @@ Public Class Flasher
 
     Private Sub _scrollTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles _scrollTimer.Elapsed
         ' Stopping during the serial write keeps ticks from overlapping. Restarting measures the
-        ' next interval from after the write.
-        _scrollTimer.Stop()
+        ' next interval from after the write. The sender is used, as Start or StopFlashing may have
+        ' replaced or cleared the field meanwhile.
+        sender.Stop()
         _FlashOn = Not _FlashOn
 
         If _FlashOn Then
@@ -107,8 +108,8 @@ Public Class Flasher
             _sourceDisplay.SendText(_destinationLine, _destinationColumn, Space(20))
         End If
 
-        ' Restart the timer
-        _scrollTimer.Start()
+        ' Restart the timer, unless it is no longer this flasher's
+        If sender Is _scrollTimer Then sender.Start()
     End Sub
 
     ''' <summary>
