@@ -84,10 +84,10 @@ Public Class Form1
     ''' <param name="Client"></param>
     ''' <returns></returns>
     Public Function GetClientText(ByVal Client As TcpClient)
-        ' A VB array declaration gives the upper bound, so this buffer holds Available + 1 bytes.
-        Dim chunk(Client.Available) As Byte
-        Client.GetStream.Read(chunk, 0, chunk.Length)
-        Return System.Text.Encoding.ASCII.GetString(chunk)
+        ' A VB array declaration gives the upper bound, so this buffer holds Available bytes.
+        Dim chunk(Client.Available - 1) As Byte
+        Dim Count As Integer = Client.GetStream.Read(chunk, 0, chunk.Length)
+        Return System.Text.Encoding.ASCII.GetString(chunk, 0, Count)
     End Function
 
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -108,6 +108,7 @@ Public Class Form1
         Try
             commonstuff.StartListener()
         Catch ex As Exception
+            lblStatus.Text = ex.Message
         End Try
 
     End Sub
@@ -149,7 +150,18 @@ Public Class Form1
                 Dim DTROn As Integer = IIf(chkDTREnabled.Checked = True, 1, 0)
                 Dim RTSOn As Integer = IIf(chkRTSEnabled.Checked = True, 1, 0)
 
-                lcdClient.Connect("localhost", 6456) 'The Server section
+                Try
+                    lcdClient.Connect("localhost", 6456) 'The Server section
+                Catch ex As Exception
+                    ' No driver listens: say why and go back to the unconnected state.
+                    lblStatus.Text = ex.Message
+                    btnConnect.Tag = 0
+                    btnDisplay.Enabled = False
+                    btnConnect.Text = btnConnect.Text.Replace("DISCONNECT", "CONNECT")
+                    lcdClient = Nothing
+                    Me.Cursor = Cursors.Default
+                    Return
+                End Try
 
                 If lcdClient.Connected Then
                     SendClientText(lcdClient, "start /port " & Port & " /baud " & Baudrate & " /parity " & Parity & " /stopbits " & StartBits & " /databits " & DataBits & " /dtrOn " & DTROn & " /rtsOn " & RTSOn)
@@ -170,6 +182,7 @@ Public Class Form1
             btnConnect.Text = btnConnect.Text.Replace("DISCONNECT", "CONNECT")
             SendClientText(lcdClient, "disconnect") 'closing the client window will close the listener
 
+            lcdClient.Close()
             lcdClient = Nothing
             Me.Cursor = Cursors.Default
         End If
