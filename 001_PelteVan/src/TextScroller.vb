@@ -74,10 +74,11 @@ Public Class TextScroller
     End Function 'NextScrollWindow
 
     Private Sub _scrollTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles _scrollTimer.Elapsed
-        ' Stopped during the serial write so that ticks never overlap.
-        _scrollTimer.Stop()
+        ' Stopped during the serial write so that ticks never overlap. The sender is used, as Start
+        ' or StopScroll may have replaced or cleared the field meanwhile.
+        sender.Stop()
         _sourceDisplay.SendText(_destinationLine, 0, NextScrollWindow(20))
-        _scrollTimer.Start()
+        If sender Is _scrollTimer Then sender.Start()
     End Sub
 
     Public Sub StopScroll()
