@@ -45,7 +45,7 @@ Public Class AsynchronousSocketClient
                         state.sb.Append(Encoding.ASCII.GetString(state.buffer, 0, bytesRead))
 
                         'Read more data.
-                        handler.BeginReceive(state.buffer, 0, 1024, SocketFlags.None, New AsyncCallback(AddressOf ReadCallback), state)
+                        handler.BeginReceive(state.buffer, 0, AsynchronousSocketState.BufferSize, SocketFlags.None, New AsyncCallback(AddressOf ReadCallback), state)
                     Else
                         ' The client has closed the connection.
                         CommonFunctions.ShutDownClient(_sourceClient)

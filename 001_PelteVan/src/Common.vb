@@ -42,7 +42,7 @@ Public Class Common
         Dim byteData() As Byte = Encoding.ASCII.GetBytes(data)
 
         ' Begin sending the data to the remote device.
-        handler.BeginSend(byteData, 0, byteData.Length, 0, New AsyncCallback(AddressOf SendCallback), handler)
+        handler.BeginSend(byteData, 0, byteData.Length, SocketFlags.None, New AsyncCallback(AddressOf SendCallback), handler)
     End Sub 'Send
 
     ''' <summary>
@@ -173,7 +173,7 @@ Public Class Common
 
         ' Reading starts before the greeting is sent, so client commands are never missed. Data is
         ' handled by the client wrapper's ReadCallback.
-        handler.BeginReceive(state.buffer, 0, AsynchronousSocketState.BufferSize, 0, New AsyncCallback(AddressOf Client.ReadCallback), state)
+        handler.BeginReceive(state.buffer, 0, AsynchronousSocketState.BufferSize, SocketFlags.None, New AsyncCallback(AddressOf Client.ReadCallback), state)
 
         ' Announce to the client that we connected
         Me.ClientConnected(sourceClient)
