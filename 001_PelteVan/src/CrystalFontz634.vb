@@ -148,12 +148,7 @@ Public Class CrystalFontz634
     ''' Returns False only when the serial write or a position conversion throws.
     ''' </summary>
     Public Function ClearLine(ByVal LineIndex As Integer) As Boolean
-        Dim ReturnValue As Boolean
-
-        Dim strBlanks As String = Space(20)
-        ReturnValue = SendText(LineIndex, 0, strBlanks)
-
-        Return ReturnValue
+        Return SendText(LineIndex, 0, Space(20))
     End Function 'ClearLine
 
     Public Sub HideCursor()
@@ -173,7 +168,7 @@ Public Class CrystalFontz634
 
         ReturnValue = True
         pkt.DataCommand = ControlCommands.DirectData
-        pkt.DataCommandParams = New Byte() {CByte(1)}
+        pkt.DataCommandParams = New Byte() {1}
         pkt.Data = Encoding.ASCII.GetBytes(Character)
 
         Try
@@ -194,7 +189,7 @@ Public Class CrystalFontz634
         Dim ReturnBytes As Byte()
 
         pkt.DataCommand = ControlCommands.DirectData
-        pkt.DataCommandParams = New Byte() {CByte(1)}
+        pkt.DataCommandParams = New Byte() {1}
         pkt.Data = Encoding.ASCII.GetBytes(Character)
 
         Try
@@ -223,7 +218,7 @@ Public Class CrystalFontz634
         Try
             SendPacket(pkt)
             pkt.DataCommand = ControlCommands.DirectData
-            pkt.DataCommandParams = New Byte() {CByte(1)}
+            pkt.DataCommandParams = New Byte() {1}
             pkt.Data = Encoding.ASCII.GetBytes(Character)
 
             ' Send packet
@@ -299,11 +294,11 @@ Public Class CrystalFontz634
         Dim intPacketLength As Integer = 1
 
         If PacketToSend.DataCommandParams IsNot Nothing Then
-            intPacketLength = intPacketLength + CType(PacketToSend.DataCommandParams.Length, Integer)
+            intPacketLength = intPacketLength + PacketToSend.DataCommandParams.Length
         End If
 
         If PacketToSend.Data IsNot Nothing Then
-            intPacketLength = intPacketLength + CType(PacketToSend.Data.Length, Integer)
+            intPacketLength = intPacketLength + PacketToSend.Data.Length
         End If
 
         Dim bytToSend(intPacketLength - 1) As Byte

@@ -20,7 +20,7 @@ Public Class CrystalFontzPacket
             Return _dataCommand
         End Get
         Set(ByVal value As Byte)
-            _dataCommand = CByte(value)
+            _dataCommand = value
         End Set
     End Property
 
@@ -54,11 +54,11 @@ Public Class CrystalFontzPacket
         Dim intPacketLength As Integer = 1
 
         If DataCommandParams IsNot Nothing Then
-            intPacketLength = intPacketLength + CType(Me.DataCommandParams.Length, Integer)
+            intPacketLength = intPacketLength + Me.DataCommandParams.Length
         End If
 
         If Data IsNot Nothing Then
-            intPacketLength = intPacketLength + CType(Data.Length, Integer)
+            intPacketLength = intPacketLength + Data.Length
         End If
 
         Dim ReturnBytes(intPacketLength - 1) As Byte
