@@ -134,17 +134,17 @@ Public Class Form1
                 Dim ParitySelectedIndex As Integer = cmbParity.SelectedIndex 'This is a hack so the combo box
                 Dim Parity As String = ParitySelectedIndex.ToString ' Uses mixed case
 
-                Dim StartBits As String = ""
+                Dim StopBits As String = ""
                 Dim DataBits As String
 
                 DataBits = cmbDataBits.SelectedItem.ToString
                 ' These are the System.IO.Ports.StopBits values: "1.5" is sent as 3 and "2" as 2.
                 If cmbStopBits.SelectedIndex = 2 Then
-                    StartBits = "3"
+                    StopBits = "3"
                 ElseIf cmbStopBits.SelectedIndex = 3 Then
-                    StartBits = "2"
+                    StopBits = "2"
                 Else
-                    StartBits = cmbStopBits.SelectedItem.ToString
+                    StopBits = cmbStopBits.SelectedItem.ToString
                 End If
 
                 Dim DTROn As Integer = IIf(chkDTREnabled.Checked = True, 1, 0)
@@ -164,7 +164,7 @@ Public Class Form1
                 End Try
 
                 If lcdClient.Connected Then
-                    SendClientText(lcdClient, "start /port " & Port & " /baud " & Baudrate & " /parity " & Parity & " /stopbits " & StartBits & " /databits " & DataBits & " /dtrOn " & DTROn & " /rtsOn " & RTSOn)
+                    SendClientText(lcdClient, "start /port " & Port & " /baud " & Baudrate & " /parity " & Parity & " /stopbits " & StopBits & " /databits " & DataBits & " /dtrOn " & DTROn & " /rtsOn " & RTSOn)
 
                     Threading.Thread.Sleep(1000)
                     SendClientText(lcdClient, "clear")
