@@ -13,7 +13,7 @@ Public Class Flasher
     ''' </summary>
     Private _FlashOn As Boolean
 
-    Private WithEvents _scrollTimer As Timers.Timer
+    Private WithEvents _flashTimer As Timers.Timer
 
     Private _sourceDisplay As CrystalFontz634 = Nothing
 
@@ -79,21 +79,21 @@ Public Class Flasher
         ' Starts the flash timer
 
         ' Clear out the timer if it's running
-        If Not _scrollTimer Is Nothing Then
-            _scrollTimer.Stop()
-            _scrollTimer = Nothing
+        If Not _flashTimer Is Nothing Then
+            _flashTimer.Stop()
+            _flashTimer = Nothing
         End If
 
         ' Rebuild and activate the timer
         If FlashDelay > 0 And _sourceDisplay IsNot Nothing Then
             ' Assigning to the WithEvents field hooks the Elapsed handler. Ticks arrive on pool
             ' threads.
-            _scrollTimer = New Timers.Timer(FlashDelay)
-            _scrollTimer.Start()
+            _flashTimer = New Timers.Timer(FlashDelay)
+            _flashTimer.Start()
         End If
     End Sub
 
-    Private Sub _scrollTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles _scrollTimer.Elapsed
+    Private Sub _flashTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles _flashTimer.Elapsed
         ' Stopping during the serial write keeps ticks from overlapping. Restarting measures the
         ' next interval from after the write. The sender is used, as Start or StopFlashing may have
         ' replaced or cleared the field meanwhile.
@@ -109,15 +109,15 @@ Public Class Flasher
         End If
 
         ' Restart the timer, unless it is no longer this flasher's
-        If sender Is _scrollTimer Then sender.Start()
+        If sender Is _flashTimer Then sender.Start()
     End Sub
 
     ''' <summary>
-    ''' Only valid after Start created a timer; before that _scrollTimer is Nothing.
+    ''' Only valid after Start created a timer; before that _flashTimer is Nothing.
     ''' </summary>
     Public Sub StopFlashing()
-        _scrollTimer.Stop()
-        _scrollTimer = Nothing
+        _flashTimer.Stop()
+        _flashTimer = Nothing
     End Sub
 
 End Class
