@@ -30,7 +30,6 @@ Public Class Common
     End Sub
 
     Public Sub Send(ByVal handler As Socket, ByVal data As String)
-        ' Convert the string data to byte data using ASCII encoding.
         If Not handler.Connected Then
             ' The text is dropped silently when the socket is no longer connected.
             Return
@@ -38,6 +37,7 @@ Public Class Common
         If Not data.EndsWith(vbCrLf) Then
             data = data & vbCrLf
         End If
+        ' Convert the string data to byte data using ASCII encoding.
         ' ASCII encoding turns any character above 127 into '?'.
         Dim byteData() As Byte = Encoding.ASCII.GetBytes(data)
 
@@ -52,11 +52,10 @@ Public Class Common
         ' Retrieve the socket from the state object.
         Dim handler As Socket = CType(ar.AsyncState, Socket)
 
-        ' Complete sending the data
         If Not handler.Connected Then
             Return
         End If
-        ' to the remote device.
+        ' Complete sending the data to the remote device.
         Try
             Dim bytesSent As Integer = handler.EndSend(ar)
             Console.WriteLine("Sent {0} bytes to client.", bytesSent)
