@@ -99,17 +99,23 @@ Public Class Flasher
         ' replaced or cleared the field meanwhile.
         sender.Stop()
         _FlashOn = Not _FlashOn
+        WriteFlash(_FlashOn)
 
-        If _FlashOn Then
+        ' Restart the timer, unless it is no longer this flasher's
+        If sender Is _flashTimer Then sender.Start()
+    End Sub
+
+    ''' <summary>
+    ''' Writes one phase of the flash to the display.
+    ''' </summary>
+    Protected Overridable Sub WriteFlash(ByVal FlashOn As Boolean)
+        If FlashOn Then
             _sourceDisplay.SendText(_destinationLine, _destinationColumn, _bufferedString)
         Else
             ' The off phase blanks 20 characters from the destination column, whatever the text
             ' length.
             _sourceDisplay.SendText(_destinationLine, _destinationColumn, Space(20))
         End If
-
-        ' Restart the timer, unless it is no longer this flasher's
-        If sender Is _flashTimer Then sender.Start()
     End Sub
 
     ''' <summary>
